@@ -2203,7 +2203,7 @@ Public Class frmMain
         Using g As Drawing.Graphics = Drawing.Graphics.FromImage(picMain.Image)
             g.TextRenderingHint = Drawing.Text.TextRenderingHint.ClearTypeGridFit
             g.DrawString(Text,
-                New Drawing.Font(pfcReigaso.Families(1), FontSize), Color, Location)
+                New Drawing.Font(pfcReigaso.Families(0), FontSize), Color, Location)
         End Using
 
     End Sub
