@@ -80,7 +80,7 @@ Public Class MissionTests
 				Dim active As List(Of ObjectStatistics) = ms.Objects.Where(Function(o) o.IsActive).ToList
 				Assert.True(active.Where(Function(o) o.DataKey = "friend_plane").Count <= 1)
 				Assert.True(active.Where(Function(o) o.DataKey = "enemy_plane" AndAlso o.AbsPos.X - ms.SelfPos.X > 580).Count <= 1)
-				Assert.All(active.Where(Function(o) o.DataKey = "enemy_plane"), Sub(o) Assert.InRange(o.AbsPos.Y, 20, 260))
+				Assert.All(active.Where(Function(o) o.DataKey = "enemy_plane"), Sub(o) Assert.InRange(o.AbsPos.Y, 20, 200))
 			Next
 			Dim keys As List(Of String) = g.Mission.Objects.Select(Function(o) o.DataKey).ToList
 			Assert.DoesNotContain("balloon", keys)
