@@ -286,6 +286,10 @@ Public Class frmMain
 
         If ProgressStat = ProgressStatValues.ShowingResult Then
 
+            ' Releases the mouse, which Mono keeps on this button until the handler returns, so
+            ' that the exit button and the help icon take clicks during the ending.
+            btnNextStage.Capture = False
+
             'マウスカーソル上書き
             btnNextStage.Cursor = Cursors.Default
 

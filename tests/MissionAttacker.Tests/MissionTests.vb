@@ -200,11 +200,11 @@ Public Class MissionTests
 	End Sub
 
 	<Fact>
-	Public Sub ExitButtonClosesTheGameDuringTheEndRoll()
+	Public Sub ExitButtonClosesTheGameDuringTheEnding()
 		Using g As New Game
+			' Clicked in the ending's wait, while the Next button's click handler still runs it.
+			Game.WhenTrue(Function() g.Form.btnExit.Visible, Sub() g.Click(g.Form.btnExit, False))
 			ToEnding(g)
-			Assert.Equal(ProgressStatValues.ShowingEndroll, ProgressStat)
-			g.Click(g.Form.btnExit)
 			Assert.True(g.Form.IsDisposed)
 		End Using
 	End Sub
