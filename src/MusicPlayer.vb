@@ -66,6 +66,9 @@ Public Class MusicPlayer
 		' データ本体破棄
 		If P_SoundData IsNot Nothing Then P_SoundData = Nothing
 
+		' プレイヤを閉じてファイルを放す
+		If wmpCtr IsNot Nothing Then wmpCtr.close()
+
 		' ファイルが残っていたら消す
 		If File.Exists(TempFile) Then File.Delete(TempFile)
 		TempFile = String.Empty
@@ -123,13 +126,13 @@ Public Class MusicPlayer
 		If LoopCount < 1 Then LoopCount = 1
 
 		' ボリュームを下げる幅
-		Dim Span As Integer = BaseLevel \ LoopCount
+		Dim Span As Single = BaseLevel / LoopCount
 
 		' ただのループ
 		If Span < 1 Then Span = 1
 		' Blocks the calling thread for about SpanMsec, and DoEvents keeps the form handling
-		' messages between steps. With the defaults there are 40 steps of 2, so the volume goes
-		' from 98 down to 20.
+		' messages between steps. With the defaults there are 40 steps of 2.5, so the volume goes
+		' from 98 down to 0.
 		For I As Integer = 1 To LoopCount
 			wmpCtr.settings.volume = BaseLevel - I * Span
 			Thread.Sleep(50)
@@ -153,13 +156,17 @@ Public Class MusicPlayer
 		' 音源がなければ失敗
 		If P_SoundData Is Nothing Then Exit Sub
 
+		' 前回のプレイヤを閉じ、そのテンポラリファイルを消す
+		If wmpCtr IsNot Nothing Then wmpCtr.close()
+		If File.Exists(TempFile) Then File.Delete(TempFile)
+
 		' テンポラリファイルを生成する
 		TempFile = MakeTempFile(P_SoundData)
 
 		' プレイヤコントロールを生成
 		wmpCtr = New WindowsMediaPlayer()
-		' autoStart is off so playback waits until the mode below is set. Async sets no mode and
-		' plays with the player's defaults.
+		' autoStart is off so playback waits until the mode below is set. Sync and Async set no
+		' mode and play with the player's defaults; Sync then waits for the track to end.
 		With wmpCtr
 			' 自動再生しない
 			.settings.autoStart = False
@@ -169,14 +176,20 @@ Public Class MusicPlayer
 
 			' 再生モードの設定
 			Select Case Flag
-				Case PlayFlags.Sync
-					.settings.setMode("sync", True)
 				Case PlayFlags.Looping
 					.settings.setMode("loop", True)
 			End Select
 
 			' 再生開始
 			.controls.play()
+
+			' 同期再生なら再生が終わるまで待つ
+			If Flag = PlayFlags.Sync Then
+				Do While .playState = WMPPlayState.wmppsPlaying OrElse .playState = WMPPlayState.wmppsTransitioning
+					Thread.Sleep(50)
+					Application.DoEvents()
+				Loop
+			End If
 		End With
 		' Status stays Playing until StopS or Dispose, including while paused or after the track
 		' ends.

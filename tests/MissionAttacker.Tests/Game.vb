@@ -93,7 +93,11 @@ Friend Class Game
 
 	''' <summary>The player inside one of the form's MusicPlayer fields.</summary>
 	Friend Function Player(Name As String) As WMPLib.WindowsMediaPlayer
-		Return CType(GetType(MusicPlayer).GetField("wmpCtr", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Field(Name)), WMPLib.WindowsMediaPlayer)
+		Return PlayerOf(CType(Field(Name), MusicPlayer))
+	End Function
+
+	Friend Shared Function PlayerOf(Music As MusicPlayer) As WMPLib.WindowsMediaPlayer
+		Return CType(GetType(MusicPlayer).GetField("wmpCtr", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Music), WMPLib.WindowsMediaPlayer)
 	End Function
 
 	Friend Function Field(Name As String) As Object

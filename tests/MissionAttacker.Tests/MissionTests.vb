@@ -5,7 +5,11 @@ Public Class MissionTests
 	<Fact>
 	Public Sub StartDrawsScenariosAndStartsMissionOne()
 		Using g As New Game
+			Dim opening As WMPLib.WindowsMediaPlayer = g.Player("mscOpening")
 			g.StartGame(5)
+			' The opening music fades out to silence, and its player lets go of the file.
+			Assert.Equal(0, opening.settings.volume)
+			Assert.Equal(String.Empty, opening.URL)
 			Assert.Equal(1, g.Stats.CurrStage)
 			Assert.Equal(5, g.Scenarios.Length)
 			Assert.Equal({Result.None, Result.None, Result.None, Result.None, Result.None}, g.Stats.MissionClear)

@@ -60,6 +60,19 @@ Public Class StartTests
 	End Sub
 
 	<Fact>
+	Public Sub MusicPlayerWaitsOutASyncTrackAndLetsGoOfThePreviousOne()
+		Using m As New MusicPlayer(GetResFile("jingle_clear"))
+			m.PlaySync()
+			Assert.Equal(WMPLib.WMPPlayState.wmppsStopped, Game.PlayerOf(m).playState)
+			Dim first As WMPLib.WindowsMediaPlayer = Game.PlayerOf(m)
+			Dim strFirst As String = first.URL
+			m.PlayLoop()
+			Assert.Equal(String.Empty, first.URL)
+			Assert.False(IO.File.Exists(strFirst))
+		End Using
+	End Sub
+
+	<Fact>
 	Public Sub FailingStepIsLoggedAndEndsTheGame()
 		Using g As New Game
 			Dim strLog As String = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(frmMain).Assembly.Location), "MissionAttacker.log")
