@@ -83,6 +83,9 @@ Public Class frmMain
     ''' </summary>
     Private Sub frmMain_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
 
+        'ゲーム終了フラグ
+        EndFlag = True
+
         'オリジナルフォントの終了
         If Not (pfcReigaso Is Nothing) Then
 
@@ -237,6 +240,7 @@ Public Class frmMain
 
             'ゲームの状態を初期化
             InitGame()
+            If IsDisposed Then Exit Sub
 
             '最初のミッションを開始
             StartMission()
@@ -445,7 +449,7 @@ Public Class frmMain
     ''' <param name="e">イベント引数</param>
     Private Sub tmrGame_Tick(sender As Object, e As EventArgs) Handles tmrGame.Tick
 
-        If ExecMission() = False Then
+        If ExecMission() = False AndAlso Not IsDisposed Then
 
             'ミッション終了
             CloseMission()
@@ -501,6 +505,7 @@ Public Class frmMain
                 picMain.Image = SetImageOpacity(imgTarget, iLoop)
 
                 Application.DoEvents()
+                If IsDisposed Then Exit Sub
 
                 Threading.Thread.Sleep(40)
 
@@ -745,6 +750,7 @@ Public Class frmMain
 
             ' A 1 s pause on the orders screen before take-off starts.
             Wait(1000)
+            If IsDisposed Then Exit Sub
 
             'SE終了
             If Not (mscSE Is Nothing) Then
@@ -811,6 +817,7 @@ Public Class frmMain
                 End If
 
                 Application.DoEvents()
+                If IsDisposed Then Exit Sub
 
                 Threading.Thread.Sleep(50)
 
@@ -1801,6 +1808,7 @@ Public Class frmMain
             ' Fades the result image from opacity 1.0 to 0.3 in steps of 0.01 every 50 ms, about
             ' 70 frames or 3.5 s.
             Do
+                If IsDisposed Then Exit Sub
 
                 '画像に遮光をかける
                 Dim imgTarget As Drawing.Image = GetResBitmap("mission_" & strResult)
@@ -1824,6 +1832,7 @@ Public Class frmMain
             EmbedImage(GetResBitmap("str_" & strResult), New Drawing.Point(240, 110))
 
             Wait(3000)
+            If IsDisposed Then Exit Sub
 
             '次のミッションを表示
             picMain.Controls.Add(btnNextStage)
@@ -1883,6 +1892,7 @@ Public Class frmMain
             Dim strClass As String = String.Empty
 
             Wait(1000)
+            If IsDisposed Then Exit Sub
 
             ' A single mission gets a fixed rating: C when cleared, D otherwise.
             If SelectedOption.StageCount = 1 Then
@@ -1918,6 +1928,7 @@ Public Class frmMain
                     picMain.Invalidate()
 
                     Wait(1000)
+                    If IsDisposed Then Exit Sub
 
                 Next
 
@@ -1951,6 +1962,7 @@ Public Class frmMain
             End If
 
             Wait(1500)
+            If IsDisposed Then Exit Sub
 
             EmbedImage(GetResBitmap("class" & strClass), New Drawing.Point(260, 230))
 
@@ -1970,6 +1982,7 @@ Public Class frmMain
             End If
 
             Wait(10000)
+            If IsDisposed Then Exit Sub
 
             'SE終了
             If Not (mscSE Is Nothing) Then
@@ -1987,6 +2000,7 @@ Public Class frmMain
             picMain.Invalidate()
 
             Wait(30000)
+            If IsDisposed Then Exit Sub
 
             'エンドロールスクロール開始
             EndrollCount = 0
@@ -2437,7 +2451,7 @@ Public Class frmMain
     Private Sub Wait(MSec As Integer)
 
         ' Busy-waits while pumping messages so the window stays responsive. EndFlag, set by
-        ' closing or by an error, ends the wait early.
+        ' closing or by an error, ends the wait early; callers stop once the form is disposed.
         Dim iStart As Integer = Environment.TickCount + MSec
         Do
 

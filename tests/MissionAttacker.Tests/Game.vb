@@ -54,15 +54,16 @@ Friend Class Game
 		XDoTool("mousemove " & pt.X & " " & pt.Y & " " & Verb & " " & Keys)
 	End Sub
 
-	''' <summary>Title to options to how-to, with the options given, and Start.</summary>
-	Friend Sub StartGame(Optional Missions As Integer = 1)
+	''' <summary>Title to options to how-to, with the options given, and Start; with Fly on, until
+	''' the plane flies.</summary>
+	Friend Sub StartGame(Optional Missions As Integer = 1, Optional Fly As Boolean = True)
 		Click(Form.picMain)
 		WaitFor(Function() Form.pnlOption.Visible, 5000)
 		Form.cboMission.SelectedValue = Missions
 		Click(Form.btnNext)
 		WaitFor(Function() Form.pnlHowto.Visible, 5000)
 		Click(Form.btnStart)
-		WaitFor(Function() ProgressStat = ProgressStatValues.PlayingStage, 30000)
+		If Fly Then WaitFor(Function() ProgressStat = ProgressStatValues.PlayingStage, 30000)
 	End Sub
 
 	''' <summary>Runs Action from a timer tick once Cond holds: the game's own waits pump messages,

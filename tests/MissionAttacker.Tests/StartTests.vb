@@ -57,6 +57,21 @@ Public Class StartTests
 			Game.Pump(200)
 			Assert.Empty(Sounds().Intersect(made))
 		End Using
+		' Closed on the orders screen, the mission stops there, with no error and no sound left.
+		Using g As New Game
+			Dim strCaption As String = Nothing
+			Game.WhenTrue(Function() Application.OpenForms.Count > 0 AndAlso Application.OpenForms(0).Text = "エラー", Sub()
+																									  strCaption = Application.OpenForms(0).Text
+																									  Application.OpenForms(0).Close()
+																								  End Sub)
+			Game.WhenTrue(Function() ProgressStat = ProgressStatValues.StartingStage, Sub() g.Form.Close())
+			g.StartGame(Fly:=False)
+			Game.Pump(3000)
+			Assert.True(g.Form.IsDisposed)
+			Assert.Null(strCaption)
+			Assert.False(g.Form.tmrGame.Enabled)
+			Assert.Empty(Sounds().Except(before))
+		End Using
 	End Sub
 
 	<Fact>
