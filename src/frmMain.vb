@@ -18,6 +18,7 @@ Public Class frmMain
 #Region "メンバー変数"
 
     Private pfcReigaso As Drawing.Text.PrivateFontCollection    'オリジナルのフォントコレクション
+    Private ptReigaso As IntPtr = IntPtr.Zero                   'フォントデータのアンマネージメモリ
 
     Private mscOpening As MusicPlayer = Nothing     'オープニング用
     Private mscBGM As MusicPlayer = Nothing         'BGM用
@@ -93,6 +94,9 @@ Public Class frmMain
 
         End If
 
+        'アンマネージメモリを開放する
+        Runtime.InteropServices.Marshal.FreeHGlobal(ptReigaso)
+
         'オープニングBGMの終了
         If Not (mscOpening Is Nothing) Then
 
@@ -122,7 +126,9 @@ Public Class frmMain
 
         'BGMファイルの削除
         Try
-            IO.File.Delete(IO.Path.GetTempPath & "MsAt@*.*")
+            For Each strFile As String In IO.Directory.GetFiles(IO.Path.GetTempPath, "MsAt@*.*")
+                IO.File.Delete(strFile)
+            Next
         Catch ex As Exception
 
         End Try
@@ -1813,7 +1819,10 @@ Public Class frmMain
                 '画像に遮光をかける
                 Dim imgTarget As Drawing.Image = GetResBitmap("mission_" & strResult)
 
+                ' The previous frame and the source picture are disposed, as in PlayOpening.
+                picMain.Image.Dispose()
                 picMain.Image = SetImageOpacity(imgTarget, iLoop)
+                imgTarget.Dispose()
 
                 Application.DoEvents()
 
@@ -2037,29 +2046,24 @@ Public Class frmMain
 
         'フォントデータを読み込む
         Dim DataByte() As Byte = My.Resources.ReigasoFont
-        ' Copies the font bytes to unmanaged memory for AddMemoryFont; the memory is released in
-        ' Finally.
-        Dim pt As IntPtr = Runtime.InteropServices.Marshal.AllocHGlobal(Runtime.InteropServices.Marshal.SizeOf(GetType(Byte)) * DataByte.Length)
+        ' Copies the font bytes to unmanaged memory for AddMemoryFont; the collection uses that
+        ' memory until it is disposed, so both are released in FormClosing.
+        ptReigaso = Runtime.InteropServices.Marshal.AllocHGlobal(Runtime.InteropServices.Marshal.SizeOf(GetType(Byte)) * DataByte.Length)
         Try
 
             '文字データをコピーする
-            Runtime.InteropServices.Marshal.Copy(DataByte, 0, pt, DataByte.Length)
+            Runtime.InteropServices.Marshal.Copy(DataByte, 0, ptReigaso, DataByte.Length)
 
             'フォントコレクションを作成する
             pfcReigaso = New Drawing.Text.PrivateFontCollection()
 
             'フォントとして認識
-            pfcReigaso.AddMemoryFont(pt, DataByte.Length)
+            pfcReigaso.AddMemoryFont(ptReigaso, DataByte.Length)
 
         Catch ex As Exception
 
             WriteLog(ex.Message, "E", "SetBaseFont")
             ShowError()
-
-        Finally
-
-            'アンマネージメモリを開放する
-            Runtime.InteropServices.Marshal.FreeHGlobal(pt)
 
         End Try
 
@@ -2084,10 +2088,11 @@ Public Class frmMain
             ' stay 1 for the matrix to apply. The caller owns the returned bitmap.
             cm.Matrix33 = Value
             cm.Matrix44 = 1
-            Dim ia As New Drawing.Imaging.ImageAttributes()
-            ia.SetColorMatrix(cm)
-            g.DrawImage(img, New Drawing.Rectangle(0, 0, img.Width, img.Height),
-                        0, 0, img.Width, img.Height, Drawing.GraphicsUnit.Pixel, ia)
+            Using ia As New Drawing.Imaging.ImageAttributes()
+                ia.SetColorMatrix(cm)
+                g.DrawImage(img, New Drawing.Rectangle(0, 0, img.Width, img.Height),
+                            0, 0, img.Width, img.Height, Drawing.GraphicsUnit.Pixel, ia)
+            End Using
         End Using
 
         Return bmp
@@ -2218,10 +2223,10 @@ Public Class frmMain
     ''' <param name="Color">書き込みに使用するブラシ</param>
     Private Sub WriteText(Location As Drawing.Point, Text As String, FontSize As Single, Color As Drawing.Brush)
 
-        Using g As Drawing.Graphics = Drawing.Graphics.FromImage(picMain.Image)
+        Using g As Drawing.Graphics = Drawing.Graphics.FromImage(picMain.Image),
+              fnt As New Drawing.Font(pfcReigaso.Families(0), FontSize)
             g.TextRenderingHint = Drawing.Text.TextRenderingHint.ClearTypeGridFit
-            g.DrawString(Text,
-                New Drawing.Font(pfcReigaso.Families(0), FontSize), Color, Location)
+            g.DrawString(Text, fnt, Color, Location)
         End Using
 
     End Sub
