@@ -106,10 +106,10 @@ Public Class ObjectData
 		Dim XmlReader As New System.IO.StringReader(My.Resources.ObjData)
 		' The resource must hold a DataTable in the form XmlSerializer writes, with its schema
 		' included.
-		Dim XmlSearlizer As New XmlSerializer(GetType(DataTable))
+		Dim XmlSerializer As New XmlSerializer(GetType(DataTable))
 
 		' データセット
-		P_Table = CType(XmlSearlizer.Deserialize(XmlReader), DataTable)
+		P_Table = CType(XmlSerializer.Deserialize(XmlReader), DataTable)
 
 	End Sub
 

@@ -378,7 +378,7 @@ Public Class frmMain
     ''' </summary>
     ''' <param name="sender">イベント発生元</param>
     ''' <param name="e">イベント引数</param>
-    Private Sub btnExitClick(sender As Object, e As EventArgs) Handles btnExit.Click
+    Private Sub btnExit_Click(sender As Object, e As EventArgs) Handles btnExit.Click
 
         If (ProgressStat = ProgressStatValues.ShowingEnding) OrElse (ProgressStat = ProgressStatValues.ShowingEndroll) Then
 
@@ -1171,7 +1171,7 @@ Public Class frmMain
                             If clsObjDt.IntVal(myObj.DataKey, "ObjType") = ObjType.Bullet Then
                                 '弾の場合
 
-                                Dim dblFireForce As Integer = clsObjDt.IntVal(myObj.DataKey, "SpeedX")
+                                Dim iFireForce As Integer = clsObjDt.IntVal(myObj.DataKey, "SpeedX")
 
                                 ' The angle is in degrees and shifted by 180. With SpeedX 10,
                                 ' Angle 0 moves (-10, 0), leftward; Angle 90 moves (0, -10),
@@ -1179,8 +1179,8 @@ Public Class frmMain
                                 ' step to whole pixels.
                                 Dim radian As Double = ((myObj.Angle - 180) * Math.PI / 180)
 
-                                Dim wX As Integer = CInt(dblFireForce * Math.Cos(radian))
-                                Dim wY As Integer = CInt(dblFireForce * Math.Sin(radian))
+                                Dim wX As Integer = CInt(iFireForce * Math.Cos(radian))
+                                Dim wY As Integer = CInt(iFireForce * Math.Sin(radian))
 
                                 nextX = myObj.AbsPos.X + wX
                                 nextY = myObj.AbsPos.Y + wY
@@ -1373,7 +1373,7 @@ Public Class frmMain
                 ' keep the values 0, 1 and 2. Only active, enemy-side, Hittable rows collide. Both
                 ' points passed to HitTest are world positions, so their offsets match the drawn
                 ' sprites.
-                If myObj.IsActive AndAlso clsObjDt.IntVal(myObj.DataKey, "Side") = Side.enemy AndAlso clsObjDt.IntVal(myObj.DataKey, "Hittable") = 1 Then
+                If myObj.IsActive AndAlso clsObjDt.IntVal(myObj.DataKey, "Side") = Side.Enemy AndAlso clsObjDt.IntVal(myObj.DataKey, "Hittable") = 1 Then
                     'あたり判定対象
 
                     If HitTest(GetResBitmap("self_" & strAlias),
@@ -1544,14 +1544,14 @@ Public Class frmMain
                 ' The alert window is 640 px of travel, 80 ticks. For example iDistance 14400 and
                 ' boss width 200 give 12600..13240, ending 320 px before the boss comes into view
                 ' at 13560.
-                Dim iEndBoss As Integer = iDistance - 640 - iImgW - 960
-                Dim iStartBoss As Integer = iEndBoss + 640
+                Dim iAlertStart As Integer = iDistance - 640 - iImgW - 960
+                Dim iAlertEnd As Integer = iAlertStart + 640
 
                 If MissionStat.AlertStarted = False Then
 
                     ' On the first tick of the alert, bwkAlertFinished is also set, so the Morse
                     ' sound starts exactly once.
-                    If MissionStat.SelfPos.X >= iEndBoss Then
+                    If MissionStat.SelfPos.X >= iAlertStart Then
 
                         bwkAlertStarted = True
                         bwkAlertFinished = True
@@ -1563,7 +1563,7 @@ Public Class frmMain
 
                     ' Past the window, AlertEnded stops all further alert handling for this
                     ' mission.
-                    If MissionStat.SelfPos.X <= iStartBoss Then
+                    If MissionStat.SelfPos.X <= iAlertEnd Then
 
                         bwkAlertStarted = True
                         bwkAlertFinished = False
@@ -1942,23 +1942,23 @@ Public Class frmMain
                 Next
 
                 '達成率に応じて評価を上げる
-                Dim dblClearFrequency As Single = CSng(iMissionClear) / SelectedOption.StageCount
+                Dim sngClearRatio As Single = CSng(iMissionClear) / SelectedOption.StageCount
 
                 ' Rating by clear ratio: all cleared gives A, 0.8 or more B, 0.5 C, 0.2 D, below
                 ' that E. For example 4 of 5 gives B and 1 of 10 gives E.
-                If dblClearFrequency >= 1 Then
+                If sngClearRatio >= 1 Then
 
                     strClass = "A"
 
-                ElseIf dblClearFrequency >= 0.8F Then
+                ElseIf sngClearRatio >= 0.8F Then
 
                     strClass = "B"
 
-                ElseIf dblClearFrequency >= 0.5F Then
+                ElseIf sngClearRatio >= 0.5F Then
 
                     strClass = "C"
 
-                ElseIf dblClearFrequency >= 0.2F Then
+                ElseIf sngClearRatio >= 0.2F Then
 
                     strClass = "D"
 
@@ -2457,12 +2457,12 @@ Public Class frmMain
 
         ' Busy-waits while pumping messages so the window stays responsive. EndFlag, set by
         ' closing or by an error, ends the wait early; callers stop once the form is disposed.
-        Dim iStart As Integer = Environment.TickCount + MSec
+        Dim iEnd As Integer = Environment.TickCount + MSec
         Do
 
             Application.DoEvents()
 
-        Loop While EndFlag = False AndAlso Environment.TickCount < iStart
+        Loop While EndFlag = False AndAlso Environment.TickCount < iEnd
 
     End Sub
 
