@@ -856,7 +856,7 @@ Public Class frmMain
             Dim iDir As Integer = GetKeyCommand()
             Dim enmDir As MoveDirection = MoveDirection.Level
             ' Pressing Up and Down together cancels out to level flight.
-            If (iDir And CInt(MoveDirection.Up)) = CInt(MoveDirection.Up) AndAlso (iDir And CInt(MoveDirection.Down)) = CInt(MoveDirection.Down) Then
+            If (iDir And MoveDirection.Up) = MoveDirection.Up AndAlso (iDir And MoveDirection.Down) = MoveDirection.Down Then
 
                 '上下同時押しの場合は中立にする
                 enmDir = MoveDirection.Level
@@ -865,14 +865,14 @@ Public Class frmMain
 
                 ' The Y limits are checked before the 5 px step, so SelfPos.Y stays within
                 ' 10..300. The weapon is released 40 px lower, at 50..340.
-                If (iDir And CInt(MoveDirection.Up)) = CInt(MoveDirection.Up) AndAlso MissionStat.SelfPos.Y - 5 >= 10 Then
+                If (iDir And MoveDirection.Up) = MoveDirection.Up AndAlso MissionStat.SelfPos.Y - 5 >= 10 Then
 
                     '上方向へ動作
                     enmDir = MoveDirection.Up
 
                 End If
 
-                If (iDir And CInt(MoveDirection.Down)) = CInt(MoveDirection.Down) AndAlso MissionStat.SelfPos.Y + 5 <= 300 Then
+                If (iDir And MoveDirection.Down) = MoveDirection.Down AndAlso MissionStat.SelfPos.Y + 5 <= 300 Then
 
                     '下方向へ動作
                     enmDir = MoveDirection.Down
@@ -908,7 +908,7 @@ Public Class frmMain
             Dim strObjTypeArm As String = If(ScenarioData(GameStat.CurrStage - 1).ArmType = Arms.Torpedo, "torpedo", "bomb")
 
             '弾発射キー押下
-            If (iDir And CInt(MoveDirection.Fire)) = CInt(MoveDirection.Fire) AndAlso MissionStat.HasArm Then
+            If (iDir And MoveDirection.Fire) = MoveDirection.Fire AndAlso MissionStat.HasArm Then
 
                 'SE終了
                 If Not (mscSE Is Nothing) Then
@@ -1004,7 +1004,7 @@ Public Class frmMain
                 End If
 
                 '出現ステージであること
-                If (CInt(row("StageType")) And CInt(ScenarioData(GameStat.CurrStage - 1).Target)) <= 0 Then
+                If (CInt(row("StageType")) And ScenarioData(GameStat.CurrStage - 1).Target) <= 0 Then
 
                     ' StageType and the target are combined as bit flags. A zero result means this
                     ' row never appears against this mission's target.
@@ -1154,8 +1154,7 @@ Public Class frmMain
             '移動処理
             For iLst = 0 To MissionStat.Objects.Count - 1
 
-                Dim myObj As New ObjectStatistics
-                myObj = MissionStat.Objects(iLst)
+                Dim myObj As ObjectStatistics = MissionStat.Objects(iLst)
 
                 If myObj.IsActive Then
                     '動作中
@@ -1366,8 +1365,7 @@ Public Class frmMain
             'オブジェクトとの接触を判定
             For iLst = 0 To MissionStat.Objects.Count - 1
 
-                Dim myObj As New ObjectStatistics
-                myObj = MissionStat.Objects(iLst)
+                Dim myObj As ObjectStatistics = MissionStat.Objects(iLst)
 
                 ' strAlias indexes {"level", "up", "down"} by enmDir, so Level, Up and Down must
                 ' keep the values 0, 1 and 2. Only active, enemy-side, Hittable rows collide. Both
@@ -1409,8 +1407,7 @@ Public Class frmMain
                 ' HasArm allows at most one per mission.
                 For iLst = 0 To MissionStat.Objects.Count - 1
 
-                    Dim myObj As New ObjectStatistics
-                    myObj = MissionStat.Objects(iLst)
+                    Dim myObj As ObjectStatistics = MissionStat.Objects(iLst)
 
                     ' Torpedo outcomes: an inactive torpedo fails; hitting the boss clears only if
                     ' it has already levelled out (UtilFlag); levelling out above Y 335 fails at
@@ -1978,7 +1975,7 @@ Public Class frmMain
             WriteText(New Drawing.Point(260, 230 + 32), "Class-" & strClass, 12, Drawing.Brushes.SlateBlue)
             ' The star count is 69 minus the class letter's ASCII code: A gives 4 stars and E
             ' none.
-            WriteText(New Drawing.Point(260, 230 + 50), New String("★"c, 69 - Asc(CType(strClass, Char))), 12, Drawing.Brushes.Yellow)
+            WriteText(New Drawing.Point(260, 230 + 50), New String("★"c, 69 - Asc(strClass)), 12, Drawing.Brushes.Yellow)
 
             picMain.Invalidate()
 
@@ -2273,20 +2270,20 @@ Public Class frmMain
         ' act on every tick.
         If Input.Keyboard.IsKeyDown(Input.Key.Up) OrElse Input.Keyboard.IsKeyDown(Input.Key.NumPad8) OrElse Input.Keyboard.IsKeyDown(Input.Key.Q) Then
 
-            iRet = iRet Or CInt(MoveDirection.Up)
+            iRet = iRet Or MoveDirection.Up
 
         End If
 
         If Input.Keyboard.IsKeyDown(Input.Key.Down) OrElse Input.Keyboard.IsKeyDown(Input.Key.NumPad2) OrElse Input.Keyboard.IsKeyDown(Input.Key.Z) Then
 
-            iRet = iRet Or CInt(MoveDirection.Down)
+            iRet = iRet Or MoveDirection.Down
 
         End If
 
         ' Fire is reported only while a weapon is loaded, so one press drops at most one weapon.
         If MissionStat.HasArm AndAlso Input.Keyboard.IsKeyDown(Input.Key.Space) Then
 
-            iRet = iRet Or CInt(MoveDirection.Fire)
+            iRet = iRet Or MoveDirection.Fire
 
         End If
 
