@@ -1052,7 +1052,7 @@ Public Class frmMain
                     For Each objChkItem As ObjectStatistics In MissionStat.Objects
 
                         If objChkItem.IsActive AndAlso clsObjDt.StrVal(objChkItem.DataKey, "Group").Equals(row("Group").ToString) _
-                            AndAlso ((objChkItem.AbsPos.X - MissionStat.SelfPos.X) > (640 - clsObjDt.IntVal(objChkItem.DataKey, "ImgW"))) Then
+                            AndAlso ((objChkItem.AbsPos.X - MissionStat.SelfPos.X) > (SizeMain.Width - clsObjDt.IntVal(objChkItem.DataKey, "ImgW"))) Then
 
                             bExistsAlready = True
                             Exit For
@@ -1079,7 +1079,7 @@ Public Class frmMain
                 If MissionStat.SelfPos.X <= (iDistance - picMain.Width - iImgW - iIntVal) AndAlso (objRnd.Next(1000) < CInt(row("Frequency"))) Then
 
                     '出現座標の定義
-                    Dim pntObj As New Drawing.Point(MissionStat.SelfPos.X + 640, 0)
+                    Dim pntObj As New Drawing.Point(MissionStat.SelfPos.X + SizeMain.Width, 0)
                     iIntVal = CInt(row("MoveType"))
                     If iIntVal.Equals(MoveType.Fixed) Then
 
