@@ -40,11 +40,14 @@ Namespace WMPLib
 		''' at its start (MPEG-1 or MPEG-2 layer III).
 		''' </summary>
 		Private Function TrackLength() As TimeSpan
-			Dim data As Byte() = IO.File.ReadAllBytes(URL)
-			Dim kbps As Integer() = If((data(1) And &H8) <> 0,
-				{0, 32, 40, 48, 56, 64, 80, 96, 112, 128, 160, 192, 224, 256, 320},
-				{0, 8, 16, 24, 32, 40, 48, 56, 64, 80, 96, 112, 128, 144, 160})
-			Return TimeSpan.FromSeconds(data.Length * 8 / (kbps(data(2) >> 4) * 1000))
+			Dim header(2) As Byte
+			Using file As IO.FileStream = IO.File.OpenRead(URL)
+				file.Read(header, 0, header.Length)
+				Dim kbps As Integer() = If((header(1) And &H8) <> 0,
+					{0, 32, 40, 48, 56, 64, 80, 96, 112, 128, 160, 192, 224, 256, 320},
+					{0, 8, 16, 24, 32, 40, 48, 56, 64, 80, 96, 112, 128, 144, 160})
+				Return TimeSpan.FromSeconds(file.Length * 8 / (kbps(header(2) >> 4) * 1000))
+			End Using
 		End Function
 	End Class
 
